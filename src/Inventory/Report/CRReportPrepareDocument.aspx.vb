@@ -3,7 +3,6 @@ Imports CrystalDecisions.CrystalReports.Engine
 Imports CrystalDecisions.ReportSource
 Imports CrystalDecisions.Web
 Imports CrystalDecisions.Shared
-Imports CrystalDecisions.Shared.ExportFormatType
 Imports System.Data.OleDb
 Imports System.Globalization
 Imports POSInventoryPOROModule
