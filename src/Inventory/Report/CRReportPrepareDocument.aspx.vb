@@ -469,7 +469,7 @@ Partial Class Inventory_Report_CRReportPrepareDocument
             Case 22
                 rowIndex = 105
             Case 23
-                rowIndex = 115
+                rowIndex = 110
             Case 24
                 rowIndex = 120
             Case 25
