@@ -28,6 +28,9 @@ Namespace CrystalDecisions.CrystalReports.Engine
             response.ContentType = "text/xml"
             response.AddHeader("Content-Disposition", If(asAttachment, "attachment", "inline") & "; filename=" & attachmentName & If(formatType = CrystalDecisions.Shared.ExportFormatType.Excel, ".xls", ".pdf"))
             dataSource.WriteXml(response.Output)
+            ' Mono does not always carry Response.End's abort past the page's own Try/Catch: what the page renders after it is not sent
+            response.Flush()
+            response.SuppressContent = True
             response.End()
         End Sub
     End Class
