@@ -54,27 +54,19 @@ Public Class PrepareDocumentTests
         Return names.Select(Function(name) row.Element(name).Value).ToArray()
     End Function
 
-    <Fact>
-    Public Sub ExportsTheDocumentAsPdf()
+    <Theory>
+    <InlineData(1, "Document.pdf")>
+    <InlineData(2, "Document.xls")>
+    Public Sub ExportsTheDocumentAsPdfOrExcel(ByVal exAction As Integer, ByVal fileName As String)
         AddBatch(91, 2, 1)
         Dim disposition As String = Nothing
-        Dim report As XElement = XDocument.Parse(Request(91, 1, 1, disposition)).Root
-        Assert.Equal("inline; filename=Document.pdf", disposition)
+        Dim report As XElement = XDocument.Parse(Request(91, exAction, 1, disposition)).Root
+        Assert.Equal("inline; filename=" & fileName, disposition)
         Assert.Equal({"Prepare Order", "PB-91", "07 January 2026"}, Cells(report.Element("dtDocHeader"), "DocumentTypeName", "DocumentNumber", "DueDate"))
         Dim rows = report.Elements("dtBatchDataTransfer").ToList()
         Assert.Equal(2, rows.Count)
         Assert.Equal({"1", "#", "Material Code", "Inventory 1", "Inventory 2", "", "Total", "Current Stock", "Remaining Stock"}, Cells(rows(0), "BatchGroup", "No", "MaterialCode", "ColData1", "ColData2", "ColData3", "SumAmount", "CurrentStock", "RemainStock"))
         Assert.Equal({"1", "1", "M001", "Material 1", "Box", "1.00", "2.00", "", "3.00"}, Cells(rows(1), "BatchGroup", "No", "MaterialCode", "MaterialName", "UnitName", "ColData1", "ColData2", "ColData3", "SumAmount"))
-    End Sub
-
-    <Fact>
-    Public Sub ExportsTheDocumentAsExcel()
-        AddBatch(92, 1, 1)
-        Dim disposition As String = Nothing
-        Dim report As XElement = XDocument.Parse(Request(92, 2, 1, disposition)).Root
-        Assert.Equal("inline; filename=Document.xls", disposition)
-        Assert.Equal("PB-92", report.Element("dtDocHeader").Element("DocumentNumber").Value)
-        Assert.Equal({"M001", "1.00"}, Cells(report.Elements("dtBatchDataTransfer")(1), "MaterialCode", "ColData1"))
     End Sub
 
     <Fact>
