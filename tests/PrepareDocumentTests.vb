@@ -70,6 +70,15 @@ Public Class PrepareDocumentTests
     End Sub
 
     <Fact>
+    Public Sub ExportsABatchWithoutDates()
+        AddBatch(92, 1, 1)
+        Execute("UPDATE documentbatch SET BatchDate = NULL, BatchDeliveryDate = NULL WHERE DocumentID = 92")
+        Dim header As XElement = Export(92).Element("dtDocHeader")
+        Assert.Equal({"PB-92", ""}, Cells(header, "DocumentNumber", "DueDate"))
+        Assert.Null(header.Element("DocumentDate"))
+    End Sub
+
+    <Fact>
     Public Sub GroupsTheInventoriesFiveToABatchGroup()
         AddBatch(93, 115, 1)
         Dim rows = Export(93).Elements("dtBatchDataTransfer").ToList()

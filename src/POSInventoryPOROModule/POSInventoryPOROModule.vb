@@ -18,8 +18,8 @@ Namespace POSInventoryPOROModule
             With docData.RequestBatchData
                 .BatchNumber = header.Rows(0)("BatchNumber")
                 .BatchRefNumber = header.Rows(0)("BatchRefNumber")
-                .BatchDate = header.Rows(0)("BatchDate")
-                .BatchDeliveryDate = header.Rows(0)("BatchDeliveryDate")
+                .BatchDate = If(IsDBNull(header.Rows(0)("BatchDate")), Nothing, header.Rows(0)("BatchDate"))
+                .BatchDeliveryDate = If(IsDBNull(header.Rows(0)("BatchDeliveryDate")), Nothing, header.Rows(0)("BatchDeliveryDate"))
                 .BatchNote = header.Rows(0)("BatchNote")
                 .InsertBatchStaffID = header.Rows(0)("InsertStaffID")
                 .UpdateBatchStaffID = header.Rows(0)("UpdateStaffID")

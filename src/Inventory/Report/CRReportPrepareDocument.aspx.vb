@@ -224,7 +224,7 @@ Partial Class Inventory_Report_CRReportPrepareDocument
         drDtl("DocumentRefNumber") = docData.RequestBatchData.BatchRefNumber
         drDtl("InvoiceRef") = ""
         If docData.RequestBatchData.BatchDate = Nothing Then
-            drDtl("DocumentDate") = ""
+            drDtl("DocumentDate") = DBNull.Value
         Else
             drDtl("DocumentDate") = docData.RequestBatchData.BatchDate.ToString("dd MMMM yyyy")
         End If
