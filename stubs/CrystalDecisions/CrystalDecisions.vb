@@ -13,6 +13,7 @@ End Namespace
 
 Namespace CrystalDecisions.CrystalReports.Engine
     Public Class ReportDocument
+        Implements IDisposable
         Private dataSource As DataSet
 
         Public Sub Load(ByVal filename As String)
@@ -32,6 +33,10 @@ Namespace CrystalDecisions.CrystalReports.Engine
             response.Flush()
             response.SuppressContent = True
             response.End()
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            dataSource = Nothing
         End Sub
     End Class
 End Namespace

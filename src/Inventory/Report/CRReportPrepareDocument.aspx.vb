@@ -103,7 +103,7 @@ Partial Class Inventory_Report_CRReportPrepareDocument
             If LoadNewDocument(Request.QueryString("DocumentShopID"), Request.QueryString("DocumentID"), 0, 0, resultText) Then
                 Dim ds As DataSet = GenarateDataset()
 
-                Dim crReportDocument As New CrystalDecisions.CrystalReports.Engine.ReportDocument
+                Using crReportDocument As New CrystalDecisions.CrystalReports.Engine.ReportDocument
                 CrReport.Visible = False
                 crReportDocument.Load(crPath)
                 crReportDocument.SetDataSource(ds)
@@ -113,6 +113,7 @@ Partial Class Inventory_Report_CRReportPrepareDocument
                 ElseIf Request.Params("exAction") = 2 Then
                     crReportDocument.ExportToHttpResponse(ExportFormatType.Excel, Response, False, "Document")
                 End If
+                End Using
             End If
 
         Catch ex As Exception
