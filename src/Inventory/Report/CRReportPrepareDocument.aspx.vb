@@ -26,7 +26,7 @@ Partial Class Inventory_Report_CRReportPrepareDocument
     Dim staffID As Integer = 2
     Dim staffRoleID As Integer = 2
     Dim pms_url As String = ""
-    Shared staffData As ClsWebInventory.Staff_Data
+    Dim staffData As ClsWebInventory.Staff_Data
     Shared shopData As ClsWebInventory.Shop_Data
 
     Dim msgSave As String = ""
