@@ -117,6 +117,7 @@ Partial Class Inventory_Report_CRReportPrepareDocument
             End If
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     Function LoadNewDocument(ByVal ShopID As Integer, ByVal DocID As Integer, ByVal oldShopID As Integer, ByVal oldDocID As Integer, ByRef resultText As String) As Boolean
@@ -295,6 +296,7 @@ Partial Class Inventory_Report_CRReportPrepareDocument
             dtStock = ClsWebInventory.Documents.CurrentStock(objDB, objCnn, dateStart, dateEnd, Request.QueryString("DocumentShopID"))
         Catch ex As Exception
 
+            Throw
         End Try
 
         If docData.PrepareMatrixBatchData.MaterialInMatrixList.Count > 0 Then
@@ -617,6 +619,7 @@ Partial Class Inventory_Report_CRReportPrepareDocument
 
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
