@@ -101,7 +101,7 @@ Partial Class Inventory_Report_CRReportPrepareDocument
             objInv = New POSInventoryPOROModule.POSInventoryPOROModule(objDB, objCnn, staffID, InvId, langID)
 
             If LoadNewDocument(Request.QueryString("DocumentShopID"), Request.QueryString("DocumentID"), 0, 0, resultText) Then
-                Dim ds As DataSet = GenarateDataset()
+                Dim ds As DataSet = GenerateDataset()
 
                 Using crReportDocument As New CrystalDecisions.CrystalReports.Engine.ReportDocument
                 CrReport.Visible = False
@@ -128,7 +128,7 @@ Partial Class Inventory_Report_CRReportPrepareDocument
             Return False
         End If
     End Function
-    Function GenarateDataset() As DataSet
+    Function GenerateDataset() As DataSet
 
         Dim dtsReport As DataSet = New DataSet()
         Dim dt As New DataTable
