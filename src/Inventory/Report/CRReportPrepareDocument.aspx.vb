@@ -47,12 +47,12 @@ Partial Class Inventory_Report_CRReportPrepareDocument
     Dim PrinterName As String = ""
 
     Dim ListLangData As New List(Of Language_Data)
-    Dim lh1 As String
-    Dim lh2 As String
-    Dim lh3 As String
-    Dim lh4 As String
-    Dim lh5 As String
-    Dim lh6 As String
+    Dim headerMaterialCode As String
+    Dim headerMaterialName As String
+    Dim headerUnitName As String
+    Dim headerSumAmount As String
+    Dim headerCurrentStock As String
+    Dim headerRemainStock As String
 
     Protected Sub Page_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
 
@@ -316,9 +316,9 @@ Partial Class Inventory_Report_CRReportPrepareDocument
                 drDtl = dtBatchList.NewRow
                 drDtl("BatchGroup") = cycleIndex
                 drDtl("No") = "#"
-                drDtl("MaterialCode") = lh1.ToString
-                drDtl("MaterialName") = lh2.ToString
-                drDtl("UnitName") = lh3.ToString
+                drDtl("MaterialCode") = headerMaterialCode.ToString
+                drDtl("MaterialName") = headerMaterialName.ToString
+                drDtl("UnitName") = headerUnitName.ToString
                 For colIndexHeader As Integer = colStartIndex To colEndIndex
                     If colIndexHeader > docData.PrepareMatrixBatchData.InventoryListInBatch.Count - 1 Then
                         drDtl("ColData" & colHeader + 1) = ""
@@ -329,9 +329,9 @@ Partial Class Inventory_Report_CRReportPrepareDocument
                     colHeader = colHeader + 1
                 Next
 
-                drDtl("SumAmount") = lh4.ToString
-                drDtl("CurrentStock") = lh5.ToString
-                drDtl("RemainStock") = lh6.ToString
+                drDtl("SumAmount") = headerSumAmount.ToString
+                drDtl("CurrentStock") = headerCurrentStock.ToString
+                drDtl("RemainStock") = headerRemainStock.ToString
 
                 dtBatchList.Rows.Add(drDtl)
                 rowStartIndex = SetColIndexStart(cycleIndex)
@@ -344,9 +344,9 @@ Partial Class Inventory_Report_CRReportPrepareDocument
                         drDtl = dtBatchList.NewRow
                         drDtl("BatchGroup") = cycleIndex
                         drDtl("No") = "#"
-                        drDtl("MaterialCode") = lh1.ToString
-                        drDtl("MaterialName") = lh2.ToString
-                        drDtl("UnitName") = lh3.ToString
+                        drDtl("MaterialCode") = headerMaterialCode.ToString
+                        drDtl("MaterialName") = headerMaterialName.ToString
+                        drDtl("UnitName") = headerUnitName.ToString
                         colStartIndex = SetColIndexStart(cycleIndex)
                         colEndIndex = SetColIndexEnd(cycleIndex)
 
@@ -360,9 +360,9 @@ Partial Class Inventory_Report_CRReportPrepareDocument
                             colHeader = colHeader + 1
                         Next
 
-                        drDtl("SumAmount") = lh4.ToString
-                        drDtl("CurrentStock") = lh5.ToString
-                        drDtl("RemainStock") = lh6.ToString
+                        drDtl("SumAmount") = headerSumAmount.ToString
+                        drDtl("CurrentStock") = headerCurrentStock.ToString
+                        drDtl("RemainStock") = headerRemainStock.ToString
 
                         dtBatchList.Rows.Add(drDtl)
                         rowStartIndex = SetColIndexStart(cycleIndex)
@@ -610,12 +610,12 @@ Partial Class Inventory_Report_CRReportPrepareDocument
             path = path & fileName
 
             ListLangData = pRoMiSeLanguage.pRoMiSeLanguage.ListLangInfo(10006, 3, -1, langID, path)
-            lh1 = ListLangData(5).Lang
-            lh2 = ListLangData(6).Lang
-            lh3 = ListLangData(7).Lang
-            lh4 = ListLangData(8).Lang
-            lh5 = ListLangData(9).Lang
-            lh6 = ListLangData(10).Lang
+            headerMaterialCode = ListLangData(5).Lang
+            headerMaterialName = ListLangData(6).Lang
+            headerUnitName = ListLangData(7).Lang
+            headerSumAmount = ListLangData(8).Lang
+            headerCurrentStock = ListLangData(9).Lang
+            headerRemainStock = ListLangData(10).Lang
 
 
         Catch ex As Exception
