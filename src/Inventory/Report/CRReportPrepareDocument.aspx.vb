@@ -316,22 +316,22 @@ Partial Class Inventory_Report_CRReportPrepareDocument
                 drDtl = dtBatchList.NewRow
                 drDtl("BatchGroup") = cycleIndex
                 drDtl("No") = "#"
-                drDtl("MaterialCode") = headerMaterialCode.ToString
-                drDtl("MaterialName") = headerMaterialName.ToString
-                drDtl("UnitName") = headerUnitName.ToString
+                drDtl("MaterialCode") = headerMaterialCode
+                drDtl("MaterialName") = headerMaterialName
+                drDtl("UnitName") = headerUnitName
                 For colIndexHeader As Integer = colStartIndex To colEndIndex
                     If colIndexHeader > docData.PrepareMatrixBatchData.InventoryListInBatch.Count - 1 Then
                         drDtl("ColData" & colHeader + 1) = ""
                     Else
-                        drDtl("ColData" & colHeader + 1) = docData.PrepareMatrixBatchData.InventoryListInBatch(colIndexHeader).InventoryName.ToString
+                        drDtl("ColData" & colHeader + 1) = docData.PrepareMatrixBatchData.InventoryListInBatch(colIndexHeader).InventoryName
                     End If
 
                     colHeader = colHeader + 1
                 Next
 
-                drDtl("SumAmount") = headerSumAmount.ToString
-                drDtl("CurrentStock") = headerCurrentStock.ToString
-                drDtl("RemainStock") = headerRemainStock.ToString
+                drDtl("SumAmount") = headerSumAmount
+                drDtl("CurrentStock") = headerCurrentStock
+                drDtl("RemainStock") = headerRemainStock
 
                 dtBatchList.Rows.Add(drDtl)
                 rowStartIndex = SetColIndexStart(cycleIndex)
@@ -344,9 +344,9 @@ Partial Class Inventory_Report_CRReportPrepareDocument
                         drDtl = dtBatchList.NewRow
                         drDtl("BatchGroup") = cycleIndex
                         drDtl("No") = "#"
-                        drDtl("MaterialCode") = headerMaterialCode.ToString
-                        drDtl("MaterialName") = headerMaterialName.ToString
-                        drDtl("UnitName") = headerUnitName.ToString
+                        drDtl("MaterialCode") = headerMaterialCode
+                        drDtl("MaterialName") = headerMaterialName
+                        drDtl("UnitName") = headerUnitName
                         colStartIndex = SetColIndexStart(cycleIndex)
                         colEndIndex = SetColIndexEnd(cycleIndex)
 
@@ -354,15 +354,15 @@ Partial Class Inventory_Report_CRReportPrepareDocument
                             If colIndexHeader > docData.PrepareMatrixBatchData.InventoryListInBatch.Count - 1 Then
                                 drDtl("ColData" & colHeader + 1) = ""
                             Else
-                                drDtl("ColData" & colHeader + 1) = docData.PrepareMatrixBatchData.InventoryListInBatch(colIndexHeader).InventoryName.ToString
+                                drDtl("ColData" & colHeader + 1) = docData.PrepareMatrixBatchData.InventoryListInBatch(colIndexHeader).InventoryName
                             End If
 
                             colHeader = colHeader + 1
                         Next
 
-                        drDtl("SumAmount") = headerSumAmount.ToString
-                        drDtl("CurrentStock") = headerCurrentStock.ToString
-                        drDtl("RemainStock") = headerRemainStock.ToString
+                        drDtl("SumAmount") = headerSumAmount
+                        drDtl("CurrentStock") = headerCurrentStock
+                        drDtl("RemainStock") = headerRemainStock
 
                         dtBatchList.Rows.Add(drDtl)
                         rowStartIndex = SetColIndexStart(cycleIndex)
@@ -375,9 +375,9 @@ Partial Class Inventory_Report_CRReportPrepareDocument
 
                     drDtl("BatchGroup") = cycleIndex
                     drDtl("No") = rowIndex + 1
-                    drDtl("MaterialCode") = docData.PrepareMatrixBatchData.MaterialInMatrixList(rowIndex).MaterialData.MaterialCode.ToString
-                    drDtl("MaterialName") = docData.PrepareMatrixBatchData.MaterialInMatrixList(rowIndex).MaterialData.MaterialName.ToString
-                    drDtl("UnitName") = docData.PrepareMatrixBatchData.MaterialInMatrixList(rowIndex).MaterialData.UnitLargeName.ToString
+                    drDtl("MaterialCode") = docData.PrepareMatrixBatchData.MaterialInMatrixList(rowIndex).MaterialData.MaterialCode
+                    drDtl("MaterialName") = docData.PrepareMatrixBatchData.MaterialInMatrixList(rowIndex).MaterialData.MaterialName
+                    drDtl("UnitName") = docData.PrepareMatrixBatchData.MaterialInMatrixList(rowIndex).MaterialData.UnitLargeName
 
                     For colIndex = rowStartIndex To rowEndIndex
                         If colIndex > docData.PrepareMatrixBatchData.MaterialInMatrixList(rowIndex).MaterialInInventoryList.Count - 1 Then
