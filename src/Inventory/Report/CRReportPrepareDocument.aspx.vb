@@ -141,14 +141,6 @@ Partial Class Inventory_Report_CRReportPrepareDocument
         Dim rowEndIndex As Integer = 0
         Dim rowStartIndex As Integer = 0
 
-        Dim displayAmount As String = ""
-
-        colStartIndex = 0
-        rowEndIndex = 0
-        colEndIndex = 0
-        rowStartIndex = 0
-
-        Dim currentCycleIndex As Integer = 0
         Dim totalCycle As Integer = 0
 
         dt.Clear()
@@ -281,7 +273,6 @@ Partial Class Inventory_Report_CRReportPrepareDocument
         dtsReport.Tables.Add(dt)
 
         Dim col As Integer = 0
-        Dim row As Integer = 0
         Dim rowIndex As Integer = 0
         Dim colIndex As Integer = 0
         Dim itemIndex As Integer = 1
